@@ -5,7 +5,7 @@ Public Class FlmReaderCoreTests
         Return flm
     End Function
 
-    Private Shared Function Find(ByVal flm As FlmReaderCore, ByVal name As String) As Section
+    Friend Shared Function Find(ByVal flm As FlmReaderCore, ByVal name As String) As Section
         For i As Integer = 0 To flm.Count - 1
             If flm.SectionItem(i).Name = name Then Return flm.SectionItem(i)
         Next

@@ -64,10 +64,6 @@ Public Class MainFormTests
         Return message
     End Function
 
-    Private Shared Function Find(ByVal flm As FlmReaderCore, ByVal name As String) As Section
-        Return Enumerable.Range(0, flm.Count).Select(Function(i) flm.SectionItem(i)).First(Function(s) s.Name = name)
-    End Function
-
     <Fact>
     Public Sub Start_OpensTheMainWindowWithItsSixTabs()
         Dim tabs As String() = Nothing
@@ -152,15 +148,15 @@ Public Class MainFormTests
         Dim flm As New FlmReaderCore
         flm.Read(outPath)
         Dim quarter As Single = CSng(Math.PI / 2)
-        AssertPoint(Moved(2, 3), 3, Find(flm, "Animation"), 4)
-        Assert.Equal(0.5F + quarter, CSng(Find(flm, "Animation").Item(7).Value), 3)
-        AssertPoint(Moved(4, -1), 2, Find(flm, "Prop"), 10)
-        Assert.Equal(0.25F + quarter, CSng(Find(flm, "Prop").Item(15).Value), 3)
-        AssertPoint(Moved(1, 1), 2, Find(flm, "Actor"), 22)
-        AssertPoint(Moved(6, 2), 7, Find(flm, "Camera"), 19)
-        AssertPoint(Moved(0, 0), 3, Find(flm, "Camera"), 22)
-        AssertPoint(Moved(3, 3), 2, Find(flm, "FX"), 4)
-        Assert.Equal("pos v3(-6000,10000,2500)" & vbNullChar, Find(flm, "TextElements").Item(1).Value)
+        AssertPoint(Moved(2, 3), 3, FlmReaderCoreTests.Find(flm, "Animation"), 4)
+        Assert.Equal(0.5F + quarter, CSng(FlmReaderCoreTests.Find(flm, "Animation").Item(7).Value), 3)
+        AssertPoint(Moved(4, -1), 2, FlmReaderCoreTests.Find(flm, "Prop"), 10)
+        Assert.Equal(0.25F + quarter, CSng(FlmReaderCoreTests.Find(flm, "Prop").Item(15).Value), 3)
+        AssertPoint(Moved(1, 1), 2, FlmReaderCoreTests.Find(flm, "Actor"), 22)
+        AssertPoint(Moved(6, 2), 7, FlmReaderCoreTests.Find(flm, "Camera"), 19)
+        AssertPoint(Moved(0, 0), 3, FlmReaderCoreTests.Find(flm, "Camera"), 22)
+        AssertPoint(Moved(3, 3), 2, FlmReaderCoreTests.Find(flm, "FX"), 4)
+        Assert.Equal("pos v3(-6000,10000,2500)" & vbNullChar, FlmReaderCoreTests.Find(flm, "TextElements").Item(1).Value)
     End Sub
 
     <Fact>
