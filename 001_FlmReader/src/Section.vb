@@ -62,7 +62,7 @@ Public Class Section
     End Property
     Public ReadOnly Property ElementItem(ByVal i As Integer) As Element
         Get
-            Return m_Elements.Item(i)
+            Return Item(i)
         End Get
     End Property
 
