@@ -153,6 +153,7 @@ Public Class MainFormTests
         AssertPoint(Moved(4, -1), 2, FlmReaderCoreTests.Find(flm, "Prop"), 10)
         Assert.Equal(0.25F + quarter, CSng(FlmReaderCoreTests.Find(flm, "Prop").Item(15).Value), 3)
         AssertPoint(Moved(1, 1), 2, FlmReaderCoreTests.Find(flm, "Actor"), 22)
+        Assert.Equal(0F + quarter, CSng(FlmReaderCoreTests.Find(flm, "Actor").Item(25).Value), 3)
         AssertPoint(Moved(6, 2), 7, FlmReaderCoreTests.Find(flm, "Camera"), 19)
         AssertPoint(Moved(0, 0), 3, FlmReaderCoreTests.Find(flm, "Camera"), 22)
         AssertPoint(Moved(3, 3), 2, FlmReaderCoreTests.Find(flm, "FX"), 4)

@@ -620,6 +620,7 @@ Public Class MainForm
 		CurrSect.ElementItem(22).Value = p.X
 		CurrSect.ElementItem(23).Value = p.Y
 		CurrSect.ElementItem(24).Value = ActorZoff
+		CurrSect.ElementItem(25).Value = RotOff
 	End Sub
 
 	Private Sub CalcOffset(ByRef CurrSect As Section, ByVal p As System.Drawing.PointF)
