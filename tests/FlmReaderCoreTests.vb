@@ -80,4 +80,13 @@ Public Class FlmReaderCoreTests
             Assert.StartsWith("Bad File Definition", ex.Message)
         Next
     End Sub
+
+    <Fact>
+    Public Sub ElementValue_StoresAnEmptyValueOverUnsetAndAValueOfAnotherType()
+        Dim text As New Element With {.Type = Element.ElementType.etText}
+        text.Value = ""
+        Assert.Equal("", text.Value)
+        text.Value = 5
+        Assert.Equal(5, text.Value)
+    End Sub
 End Class

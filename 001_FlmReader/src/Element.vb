@@ -118,8 +118,9 @@ Public Class Element
         End Get
         Set(ByVal Value As Object)
             ' Only a changed value marks the element dirty; assigning an equal value leaves the
-            ' flag as it was.
-            If Value <> m_Value Then
+            ' flag as it was. Object.Equals also tells an unset value and a value of another type
+            ' from the new one.
+            If Not Object.Equals(Value, m_Value) Then
                 m_Value = Value
                 m_blnIsDirty = True
             End If

@@ -800,11 +800,12 @@ Public Class FlmReaderCore
 
     ''' <summary>
     ''' FileMode.Create truncates an existing file before the first section is written. Only
-    ''' IOException is caught, so other failures propagate to the caller.
+    ''' IOException is caught, so other failures propagate to the caller; the file is closed
+    ''' either way.
     ''' </summary>
     Public Function Write(ByVal FileName As String) As Boolean
         'Save current Document to FileName
-        Dim wr As BinaryWriter
+        Dim wr As BinaryWriter = Nothing
         Dim SectionInfo, FieldIndex As Int32
         Dim fs As FileStream
         Dim sct As Section
@@ -858,10 +859,11 @@ Public Class FlmReaderCore
                     End Select
                 Next
             Next
-            wr.Close()
         Catch ex As IOException
             MsgBox("Cannot open file " & FileName & ":" & ex.ToString)
             Return False
+        Finally
+            If wr IsNot Nothing Then wr.Close()
         End Try
         Return True
     End Function
