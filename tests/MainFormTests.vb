@@ -128,7 +128,9 @@ Public Class MainFormTests
         OnUiThread(Sub()
                        Dim form As New MainForm
                        form.Show()
-                       ClickAndChoose(form, "Button1", SceneBuilder.Sample().Save())
+                       Dim scene = SceneBuilder.Sample()
+                       scene.Texts(1) = "pos v3(1000,2000,500) to v3(7,8,9)" & vbNullChar
+                       ClickAndChoose(form, "Button1", scene.Save())
                        Ctl(Of NumericUpDown)(form, "numX").Value = 10
                        Ctl(Of NumericUpDown)(form, "numY").Value = -5
                        Ctl(Of NumericUpDown)(form, "numZ").Value = 2
@@ -157,7 +159,25 @@ Public Class MainFormTests
         AssertPoint(Moved(6, 2), 7, FlmReaderCoreTests.Find(flm, "Camera"), 19)
         AssertPoint(Moved(0, 0), 3, FlmReaderCoreTests.Find(flm, "Camera"), 22)
         AssertPoint(Moved(3, 3), 2, FlmReaderCoreTests.Find(flm, "FX"), 4)
-        Assert.Equal("pos v3(-6000,10000,2500)" & vbNullChar, FlmReaderCoreTests.Find(flm, "TextElements").Item(1).Value)
+        Assert.Equal("pos v3(-6000,10000,2500) to v3(7,8,9)" & vbNullChar, FlmReaderCoreTests.Find(flm, "TextElements").Item(1).Value)
+    End Sub
+
+    <Fact>
+    Public Sub LoadAndSave_KeepAnFxTextWhoseOnlyV3IsItsNormal()
+        Dim scene = SceneBuilder.Sample()
+        scene.Texts(1) = "dir, normal v3(0,0,1000)" & vbNullChar
+        Dim outPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".flm")
+        Dim messages As String() = Nothing
+        OnUiThread(Sub()
+                       Dim form As New MainForm
+                       form.Show()
+                       messages = {ClickAndChoose(form, "Button1", scene.Save()), ClickAndChoose(form, "btnGo", outPath)}
+                       form.Close()
+                   End Sub)
+        Assert.Equal({Nothing, Nothing}, messages)
+        Dim flm As New FlmReaderCore
+        flm.Read(outPath)
+        Assert.Equal(scene.Texts(1), FlmReaderCoreTests.Find(flm, "TextElements").Item(1).Value)
     End Sub
 
     <Fact>

@@ -14,6 +14,8 @@ Public Class MainForm
 	Dim TE As New Section
 
 	Private gPoints As New List(Of System.Drawing.PointF)
+	' The FX coordinate triple that GetFxXYZ reads and SetFxXYZ replaces.
+	Private Const FxPattern As String = "(?<!,\snormal\s*)(?:v3\()(?<X>-*\d+),\s?(?<Y>-*\d+),\s?(?<Z>-*\d+)"
 #End Region
 
 
@@ -48,9 +50,9 @@ Public Class MainForm
 					fileIsOpen = True
 
 					'setup for next time
-					LastDirUsed = Path.GetFileName(dlgOpenFile.FileName)
+					LastDirUsed = Path.GetDirectoryName(dlgOpenFile.FileName)
 					'update data form with result
-					txtSceneIn.Text = LastDirUsed
+					txtSceneIn.Text = Path.GetFileName(dlgOpenFile.FileName)
 					' FindTE must run before PrepData, because Extras and FX look their names up
 					' in TE.
 					Call FindTE()
@@ -206,12 +208,12 @@ Public Class MainForm
 						FindMax(hMaxX, hMaxY, hMaxZ, tmpPos)
 						gPoints.Add(New System.Drawing.PointF(tmpPos.X, tmpPos.Y))
 						' Element 23 is a TE index, or -1 when the FX has no string. Only strings
-						' containing "v3(" add a second point.
+						' matching FxPattern add a second point.
 						If CurrSect.ElementItem(23).Value <> -1 Then
 							TEindex = CurrSect.ElementItem(23).Value
 							tmpFx = TE.ElementItem(TEindex).Value
 							tmpFx = tmpFx.Trim(Microsoft.VisualBasic.vbNullChar)
-							If tmpFx.Contains("v3(") Then
+							If Regex.IsMatch(tmpFx, FxPattern) Then
 								Dim tmpPosFx As Pos3D
 								tmpPosFx = GetFxXYZ(tmpFx)
 								FindMin(hMinX, hMinY, hMinZ, tmpPosFx)
@@ -353,10 +355,10 @@ Public Class MainForm
 						If TEindex <> -1 Then
 							tmpFx = TE.ElementItem(TEindex).Value
 							tmpFx = tmpFx.Trim(Microsoft.VisualBasic.vbNullChar)
-							' This is the same "v3(" test PrepData used to decide whether it added
+							' This is the same FxPattern test PrepData used to decide whether it added
 							' the FX's second point. Here the point is consumed only when that
 							' test passes.
-							If tmpFx.Contains("v3(") Then
+							If Regex.IsMatch(tmpFx, FxPattern) Then
 								SetFxXYZ(TE, TEindex, dPoints(iPt0))
 								iPt0 += 1
 							End If
@@ -382,7 +384,7 @@ Public Class MainForm
 				flmFile.RecalcTEO()
 				flmFile.Write(dlgSaveFile.FileName)
 				'setup for next time
-				LastDirUsed = Path.GetFullPath(dlgSaveFile.FileName)
+				LastDirUsed = Path.GetDirectoryName(dlgSaveFile.FileName)
 			End If
 			' The sections were already changed in memory, even if the dialog was cancelled.
 			' Dropping the file forces a reload, so the transform is never applied twice.
@@ -526,7 +528,7 @@ Public Class MainForm
 		' Captures the first integer triple after "v3(" that is not preceded by ", normal". With
 		' ExplicitCapture only the named groups count, so Split returns: text before, X, Y, Z,
 		' text after. Values are in thousandths, so "v3(1500,-200,0)" gives 1.5, -0.2, 0.
-		Dim FxRegex As New Regex("(?<!,\snormal\s*)(?:v3\()(?<X>-*\d+),\s?(?<Y>-*\d+),\s?(?<Z>-*\d+)", RegexOptions.ExplicitCapture)
+		Dim FxRegex As New Regex(FxPattern, RegexOptions.ExplicitCapture)
 		Dim FxStringArr As String()
 
 		FxStringArr = FxRegex.Split(fxString)
@@ -555,10 +557,10 @@ Public Class MainForm
 		Dim newZ As Int32 = FxZ * 1000
 
 
-		Dim FxRegex As New Regex("(?<!,\snormal\s*)(?:v3\()(?<X>-*\d+),\s?(?<Y>-*\d+),\s?(?<Z>-*\d+)", RegexOptions.ExplicitCapture)
-		FxStringArr = FxRegex.Split(FxString)
-		' Index 4 is the text after the first match. The new integers replace the old triple in
-		' place.
+		Dim FxRegex As New Regex(FxPattern, RegexOptions.ExplicitCapture)
+		FxStringArr = FxRegex.Split(FxString, 2)
+		' Index 4 is the text after the first match, up to the end. The new integers replace the
+		' old triple in place.
 		Dim newFx As String = FxStringArr(0) & "v3(" & newX & "," & newY & "," & newZ & FxStringArr(4)
 		TE.ElementItem(Index).Value = newFx
 	End Sub
@@ -601,10 +603,10 @@ Public Class MainForm
 	End Sub
 
 	Private Sub CalcActorOffset(ByRef CurrSect As Section, ByVal p As System.Drawing.PointF)
-		' No actor info is taken from an actor type less than 80,
-		' and if it is >= 80 it comes from 22-24, not 4-6.
+		' No actor info is taken from an actor type of 64 or less, the same types GetActorXYZ
+		' reads nothing from, and above 64 it comes from 22-24, not 4-6.
 
-		If (CurrSect.ElementItem(1).Value) < 80 Then Exit Sub
+		If (CurrSect.ElementItem(1).Value) <= 64 Then Exit Sub
 
 		' For actors the height is element 24 and the rotation is element 25, not 6 and 7.
 		Dim ActorZoff As Single = CurrSect.ElementItem(24).Value
