@@ -56,12 +56,12 @@ Public Class FlmReaderCore
     Public Function Read(ByVal FileName As String) As Boolean
         Dim arrBytes() As Byte
         Dim br As BinaryReader
-        Dim iIndex As Integer
+        Dim iCount As Integer
         Dim SecNum As Integer = 0
         Dim srcHeader, srcExtras, srcEnvPyros, srcGenres, srcTEOffsets, srcTextEntries, srcDirections, srcSliders, srcEndBlock As Section
         Dim srcType As Section
-        Dim SectionInfo As Int32
-        Dim sStartBlock As Int32
+        Dim ElementIndex As Int32
+        Dim BlockNum As Int32
         Dim arrLength As Int32
         ' Assigns the field directly, so loading does not mark the document dirty the way the
         ' FileName setter does.
@@ -134,12 +134,12 @@ Public Class FlmReaderCore
         srcExtras.Name = "Extras"
         srcExtras.Desc = "Extras TextEntry indexes, Count @ Header.Element(20)"
         srcExtras.Type = ElementType.etInt32
-        iIndex = srcHeader.Item(20).Value
+        iCount = srcHeader.Item(20).Value
         ' A zero count adds no section and no key, so the keys of later sections depend on which
         ' counts are non-zero. Find sections by Name, not by a fixed number.
-        If iIndex > 0 Then
-            For SectionInfo = 0 To iIndex - 1
-                srcExtras.DefineElement("Extra-" & SectionInfo, "Index TE: ", ElementType.etInt32, 0, False, True)
+        If iCount > 0 Then
+            For ElementIndex = 0 To iCount - 1
+                srcExtras.DefineElement("Extra-" & ElementIndex, "Index TE: ", ElementType.etInt32, 0, False, True)
             Next
             srcExtras.ReadAll(ms)
             m_Sections.Add(SecNum, srcExtras)
@@ -151,10 +151,10 @@ Public Class FlmReaderCore
         srcEnvPyros.Name = "EnvPyros"
         srcEnvPyros.Desc = "Crane rig and pyrotechnics TextEntry. Count @ Header.Element(12) Usually ony zero or one."
         srcEnvPyros.Type = ElementType.etInt32
-        iIndex = srcHeader.Item(12).Value
-        If (iIndex > 0) Then
-            For SectionInfo = 0 To iIndex - 1
-                srcEnvPyros.DefineElement("EnvPyro-" & SectionInfo, "Index TE: ", ElementType.etInt32, 0, False, True)
+        iCount = srcHeader.Item(12).Value
+        If (iCount > 0) Then
+            For ElementIndex = 0 To iCount - 1
+                srcEnvPyros.DefineElement("EnvPyro-" & ElementIndex, "Index TE: ", ElementType.etInt32, 0, False, True)
             Next
             srcEnvPyros.ReadAll(ms)
             m_Sections.Add(SecNum, srcEnvPyros)
@@ -166,10 +166,10 @@ Public Class FlmReaderCore
         srcGenres.Name = "Genres"
         srcGenres.Desc = "Genre TextEntries, Count @ Header.Element(11)"
         srcGenres.Type = ElementType.etInt32
-        iIndex = srcHeader.Item(11).Value
-        If (iIndex > 0) Then
-            For SectionInfo = 0 To iIndex - 1
-                srcGenres.DefineElement("Genre-" & SectionInfo, "Index TE:  ", ElementType.etInt32, 0, False, True)
+        iCount = srcHeader.Item(11).Value
+        If (iCount > 0) Then
+            For ElementIndex = 0 To iCount - 1
+                srcGenres.DefineElement("Genre-" & ElementIndex, "Index TE:  ", ElementType.etInt32, 0, False, True)
             Next
             srcGenres.ReadAll(ms)
             m_Sections.Add(SecNum, srcGenres)
@@ -181,10 +181,10 @@ Public Class FlmReaderCore
         srcTEOffsets.Name = "TEOffsets"
         srcTEOffsets.Desc = "TextEntry Offsets from this section's start, Count @ Header.Element(13) Only used for loading hints for TextElements"
         srcTEOffsets.Type = ElementType.etInt32
-        iIndex = srcHeader.Item(13).Value
-        If (iIndex > 0) Then
-            For SectionInfo = 0 To iIndex - 1
-                srcTEOffsets.DefineElement("TEOffset-" & SectionInfo, "Int32 " & SectionInfo, ElementType.etInt32, 0, False, False)
+        iCount = srcHeader.Item(13).Value
+        If (iCount > 0) Then
+            For ElementIndex = 0 To iCount - 1
+                srcTEOffsets.DefineElement("TEOffset-" & ElementIndex, "Int32 " & ElementIndex, ElementType.etInt32, 0, False, False)
             Next
             srcTEOffsets.ReadAll(ms)
             m_Sections.Add(SecNum, srcTEOffsets)
@@ -196,17 +196,17 @@ Public Class FlmReaderCore
         srcTextEntries.Name = "TextElements"
         srcTextEntries.Desc = "Strings, lengths in offsets in TEOffsets, Count @ Header.Element(13)"
         srcTextEntries.Type = ElementType.etText
-        iIndex = srcHeader.Item(13).Value
-        If (iIndex > 0) Then
-            For SectionInfo = 0 To iIndex - 1
-                If SectionInfo = iIndex - 1 Then
+        iCount = srcHeader.Item(13).Value
+        If (iCount > 0) Then
+            For ElementIndex = 0 To iCount - 1
+                If ElementIndex = iCount - 1 Then
                     ' Entry lengths come from offset differences, and the last entry runs to
                     ' TextElementSize. Offsets 0, 6 and 15 with TextElementSize 20 give lengths 6,
                     ' 9 and 5. The offsets must be ascending and the last must be no larger than
                     ' TextElementSize, or a length comes out negative.
-                    srcTextEntries.DefineElement("String-" & SectionInfo, "String " & SectionInfo, ElementType.etText, CInt(srcHeader.Item(2).Value) - CInt(srcTEOffsets.Item(SectionInfo).Value), False, False)
+                    srcTextEntries.DefineElement("String-" & ElementIndex, "String " & ElementIndex, ElementType.etText, CInt(srcHeader.Item(2).Value) - CInt(srcTEOffsets.Item(ElementIndex).Value), False, False)
                 Else
-                    srcTextEntries.DefineElement("String-" & SectionInfo, "String " & SectionInfo, ElementType.etText, CInt(srcTEOffsets.Item(SectionInfo + 1).Value) - CInt(srcTEOffsets.Item(SectionInfo).Value), False, False)
+                    srcTextEntries.DefineElement("String-" & ElementIndex, "String " & ElementIndex, ElementType.etText, CInt(srcTEOffsets.Item(ElementIndex + 1).Value) - CInt(srcTEOffsets.Item(ElementIndex).Value), False, False)
                 End If
             Next
             srcTextEntries.ReadAll(ms)
@@ -219,14 +219,14 @@ Public Class FlmReaderCore
         srcDirections.Name = "Direction"
         srcDirections.Desc = "TextEntrys for corresponding 'action','cut','take_end','dummy_extra', Count @ Header(17)"
         srcDirections.Type = ElementType.etVaries
-        iIndex = srcHeader.Item(17).Value
-        If (iIndex > 0) Then
-            For SectionInfo = 0 To iIndex - 1
+        iCount = srcHeader.Item(17).Value
+        If (iCount > 0) Then
+            For ElementIndex = 0 To iCount - 1
                 ' Each direction is 8 bytes: a TE index and two Int16 values. The element names
                 ' repeat for every entry.
                 srcDirections.DefineElement("DirectionTE: ", "Int32 TE:", ElementType.etInt32, 0, False, True)
-                srcDirections.DefineElement("DirectionData", "Int16 " & SectionInfo, ElementType.etInt16, 0, False, False)
-                srcDirections.DefineElement("DirectionData", "Int16 " & SectionInfo, ElementType.etInt16, 0, False, False)
+                srcDirections.DefineElement("DirectionData", "Int16 " & ElementIndex, ElementType.etInt16, 0, False, False)
+                srcDirections.DefineElement("DirectionData", "Int16 " & ElementIndex, ElementType.etInt16, 0, False, False)
             Next
             srcDirections.ReadAll(ms)
             m_Sections.Add(SecNum, srcDirections)
@@ -243,7 +243,7 @@ Public Class FlmReaderCore
         Dim rdr As New BinaryReader(ms)
         Dim intSlider As Integer
         Dim blockCounter As Integer
-        Dim iPtr As Integer
+        Dim iPositionCount As Integer
         Dim intSliderTE As Integer
 
         intSlider = CInt(srcHeader.Item(14).Value)
@@ -253,15 +253,15 @@ Public Class FlmReaderCore
             ' + 1 + 1 = 6 Int32s, or 24 bytes.
             srcSliders.Start = CInt(rdr.BaseStream.Position)
             While blockCounter <> intSlider
-                iPtr = rdr.ReadInt32
+                iPositionCount = rdr.ReadInt32
                 ' Slider i takes text entry i as its description. Each position takes the entry
                 ' named by its own index, so every index read here must fall within the
                 ' TextElements section.
                 srcSliders.DefineElement("SliderElement " & blockCounter, srcTextEntries.Item(blockCounter).Value, ElementType.etInt32, 0, False, False)
-                If iPtr > 0 Then
-                    For SectionInfo = 0 To iPtr - 1
+                If iPositionCount > 0 Then
+                    For ElementIndex = 0 To iPositionCount - 1
                         intSliderTE = rdr.ReadInt32
-                        srcSliders.DefineElement("SliderPosition" & SectionInfo, srcTextEntries.Item(intSliderTE).Value, ElementType.etInt32, 0, False, False)
+                        srcSliders.DefineElement("SliderPosition" & ElementIndex, srcTextEntries.Item(intSliderTE).Value, ElementType.etInt32, 0, False, False)
                     Next
                 End If
                 blockCounter += 1
@@ -284,8 +284,8 @@ Public Class FlmReaderCore
         srcEndBlock.Type = ElementType.etInt32
         ' EndBlock holds one Int32 per slider. The values are read as they are and are not checked
         ' for -1.
-        For SectionInfo = 0 To CInt(srcHeader.Item(14).Value) - 1
-            srcEndBlock.DefineElement(SectionInfo & "_EndBlock", "-1 Elements ", ElementType.etInt32, 0, False, False)
+        For ElementIndex = 0 To CInt(srcHeader.Item(14).Value) - 1
+            srcEndBlock.DefineElement(ElementIndex & "_EndBlock", "-1 Elements ", ElementType.etInt32, 0, False, False)
         Next
         srcEndBlock.ReadAll(ms)
         m_Sections.Add(SecNum, srcEndBlock)
@@ -294,7 +294,7 @@ Public Class FlmReaderCore
         'Define DataBlocks According to type
         'Section (or object) size should be multiples of 4 bytes
         'Sections may terminate with a block of [-1,8]
-        Dim sType, sSize As New Int32
+        Dim sType, sSize As Int32
         While rdr.BaseStream.Position < rdr.BaseStream.Length
             sType = rdr.ReadInt32
             sSize = rdr.ReadInt32
@@ -315,9 +315,9 @@ Public Class FlmReaderCore
                 Case 0
                     '0 ~ AnimSubItem
                     srcType.Name = "Type0"
-                    ' sStartBlock numbers the data blocks from 0 and only appears in descriptions.
+                    ' BlockNum numbers the data blocks from 0 and only appears in descriptions.
                     ' It is separate from SecNum.
-                    srcType.Desc = "Section Type 0, Section #" & sStartBlock
+                    srcType.Desc = "Section Type 0, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 0", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [72,76,84,96,100,120]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -342,14 +342,14 @@ Public Class FlmReaderCore
                     ' The fixed fields above add up to 72 bytes. Each further 4 bytes of Size
                     ' becomes one Oversize Int32, so Size 84 gives three.
                     If sSize > 72 Then
-                        For SectionInfo = 0 To (sSize - 72) / 4 - 1
-                            srcType.DefineElement("Oversize", "RefBlock, Links1, or Links2 OverSize " & SectionInfo, ElementType.etInt32, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 72) / 4 - 1
+                            srcType.DefineElement("Oversize", "RefBlock, Links1, or Links2 OverSize " & ElementIndex, ElementType.etInt32, 0, False, False)
                         Next
                     End If
                 Case 1
                     'Animation Object (AI Action)
                     srcType.Name = "Animation"
-                    srcType.Desc = "Animation Object, Section #" & sStartBlock
+                    srcType.Desc = "Animation Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 1", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [84, 88]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -377,14 +377,14 @@ Public Class FlmReaderCore
                     ' The fixed Animation fields add up to 84 bytes, so Size 88 adds one Oversize
                     ' Int32.
                     If sSize > 84 Then
-                        For SectionInfo = 0 To (sSize - 84) / 4 - 1
-                            srcType.DefineElement("Oversize", "RefBlock, Links1, or Links2 OverSize " & SectionInfo, ElementType.etInt32, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 84) / 4 - 1
+                            srcType.DefineElement("Oversize", "RefBlock, Links1, or Links2 OverSize " & ElementIndex, ElementType.etInt32, 0, False, False)
                         Next
                     End If
                 Case 2
                     'MotionPath Object
                     srcType.Name = "MotionPath"
-                    srcType.Desc = "MotionPath Object, Section #" & sStartBlock
+                    srcType.Desc = "MotionPath Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 2", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [132]", ElementType.etInt32, 0, False, False)
 
@@ -425,8 +425,8 @@ Public Class FlmReaderCore
                     ' The fixed MotionPath fields total 132 bytes. Anything beyond that is read as
                     ' Oversize Int32s.
                     If sSize > 132 Then
-                        For SectionInfo = 0 To (sSize - 132) / 4 - 1
-                            srcType.DefineElement("Oversize", "RefBlock, Links1, or Links2 OverSize " & SectionInfo, ElementType.etInt32, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 132) / 4 - 1
+                            srcType.DefineElement("Oversize", "RefBlock, Links1, or Links2 OverSize " & ElementIndex, ElementType.etInt32, 0, False, False)
                         Next
                     End If
                 Case 3
@@ -437,7 +437,7 @@ Public Class FlmReaderCore
                     rdr.BaseStream.Seek(-65, SeekOrigin.Current)
 
                     srcType.Name = "Branch"
-                    srcType.Desc = "Branch Object, Section #" & sStartBlock
+                    srcType.Desc = "Branch Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 3", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [104,120,128,136...380]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -469,17 +469,17 @@ Public Class FlmReaderCore
                     ' The fixed part is 76 bytes: 64 up to the count byte plus 12 bytes. The rest
                     ' is 12-byte refblocks plus 4 bytes per weight. Size 116 with a count of 4
                     ' gives (116 - 76 - 16) / 12 = 2 refblocks, followed by 4 weights.
-                    For SectionInfo = 0 To (sSize - 76 - (intBrCt * 4)) / 12 - 1
+                    For ElementIndex = 0 To (sSize - 76 - (intBrCt * 4)) / 12 - 1
                         srcType.DefineElement("NextElement", "Refblock: Ref to Next Item ID", ElementType.etInt32, 0, True, False)
                         srcType.DefineElement("Actor", "Refblock: Actor ? [-1,0]", ElementType.etInt32, 0, False, False)
                         srcType.DefineElement("3_Int", "Refblock: [120]", ElementType.etInt32, 0, False, False)
                     Next
-                    For SectionInfo = 0 To intBrCt - 1
-                        srcType.DefineElement("Weight", "Branch Weight? " & SectionInfo, ElementType.etSingle, 0, False, False)
+                    For ElementIndex = 0 To intBrCt - 1
+                        srcType.DefineElement("Weight", "Branch Weight? " & ElementIndex, ElementType.etSingle, 0, False, False)
                     Next
                 Case 4
                     srcType.Name = "Type4"
-                    srcType.Desc = "Section Type 4, Section #" & sStartBlock
+                    srcType.Desc = "Section Type 4, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 4", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [144,148,152]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -534,14 +534,14 @@ Public Class FlmReaderCore
                     ' The fixed Type4 fields total 144 bytes, counting the two Int16 fields named
                     ' 4_Int. Size 152 adds two Oversize values.
                     If sSize > 144 Then
-                        For SectionInfo = 0 To (sSize - 144) / 4 - 1
-                            srcType.DefineElement("Oversize", "Oversize Int32 " & SectionInfo, ElementType.etInt32, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 144) / 4 - 1
+                            srcType.DefineElement("Oversize", "Oversize Int32 " & ElementIndex, ElementType.etInt32, 0, False, False)
                         Next
                     End If
                 Case 5
                     'Prop Object
                     srcType.Name = "Prop"
-                    srcType.Desc = "Prop Object, Section #" & sStartBlock
+                    srcType.Desc = "Prop Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 5", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [64,80]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -568,8 +568,8 @@ Public Class FlmReaderCore
                         srcType.DefineElement("5_Single", "[0]", ElementType.etSingle, 0, False, False)
                     End If
                     If sSize > 80 Then
-                        For SectionInfo = 0 To (sSize - 80) / 4 - 1
-                            srcType.DefineElement("Oversize", "OverSize Int32 " & SectionInfo, ElementType.etSingle, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 80) / 4 - 1
+                            srcType.DefineElement("Oversize", "OverSize Int32 " & ElementIndex, ElementType.etSingle, 0, False, False)
                         Next
                     End If
                 Case 6
@@ -591,7 +591,7 @@ Public Class FlmReaderCore
                     ' fixed bytes, plus 16 when Gender exceeds 10, plus 4 per genre. Gender 19
                     ' with GenreCount 2 gives 64 + 16 + 8 = 88 bytes.
                     srcType.Name = "Actor"
-                    srcType.Desc = "Actor Object, Section #" & sStartBlock
+                    srcType.Desc = "Actor Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 6", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [72]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -630,14 +630,14 @@ Public Class FlmReaderCore
                     End If
 
                     If intOSCCond > 0 Then
-                        For SectionInfo = 0 To intOSCCond - 1
-                            srcType.DefineElement("Oversize" & SectionInfo, "TE: Oversize Genre " & SectionInfo, ElementType.etInt32, 0, False, True)
+                        For ElementIndex = 0 To intOSCCond - 1
+                            srcType.DefineElement("Oversize" & ElementIndex, "TE: Oversize Genre " & ElementIndex, ElementType.etInt32, 0, False, True)
                         Next
                     End If
                 Case 7
                     'Camera Object
                     srcType.Name = "Camera"
-                    srcType.Desc = "Camera Object, Section #" & sStartBlock
+                    srcType.Desc = "Camera Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 7", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [116,120,124,148]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -676,14 +676,14 @@ Public Class FlmReaderCore
                     ' The fixed Camera fields total 116 bytes, so Size 124 adds two Oversize
                     ' Int32s.
                     If sSize > 116 Then
-                        For SectionInfo = 0 To (sSize - 116) / 4 - 1
-                            srcType.DefineElement("Oversize", "RefBlock? OverSize Int32 " & SectionInfo, ElementType.etInt32, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 116) / 4 - 1
+                            srcType.DefineElement("Oversize", "RefBlock? OverSize Int32 " & ElementIndex, ElementType.etInt32, 0, False, False)
                         Next
                     End If
                 Case 8
                     'Set Object
                     srcType.Name = "Set"
-                    srcType.Desc = "Set Object, Section #" & sStartBlock
+                    srcType.Desc = "Set Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 8", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [80]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -708,14 +708,14 @@ Public Class FlmReaderCore
 
                     ' The fixed Set fields total 80 bytes.
                     If sSize > 80 Then
-                        For SectionInfo = 0 To (sSize - 80) / 4 - 1
-                            srcType.DefineElement("Oversize", "OverSize Int32 " & SectionInfo, ElementType.etInt32, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 80) / 4 - 1
+                            srcType.DefineElement("Oversize", "OverSize Int32 " & ElementIndex, ElementType.etInt32, 0, False, False)
                         Next
                     End If
                 Case 9
                     'FX Item
                     srcType.Name = "FX"
-                    srcType.Desc = "FX Object, Section #" & sStartBlock
+                    srcType.Desc = "FX Object, Section #" & BlockNum
                     srcType.DefineElement("Type", "Type 9", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("Size", "Size [124,128]", ElementType.etInt32, 0, False, False)
                     srcType.DefineElement("ID", "Section ID", ElementType.etInt32, 0, True, False)
@@ -749,21 +749,21 @@ Public Class FlmReaderCore
                     srcType.DefineElement("9_Int", "Refblock: Unknown [120]", ElementType.etInt32, 0, False, False)
                     ' The fixed FX fields total 124 bytes, so Size 128 adds one Oversize Int32.
                     If sSize > 124 Then
-                        For SectionInfo = 0 To (sSize - 124) / 4 - 1
-                            srcType.DefineElement("Oversize", "OverSize Int32 " & SectionInfo, ElementType.etInt32, 0, False, False)
+                        For ElementIndex = 0 To (sSize - 124) / 4 - 1
+                            srcType.DefineElement("Oversize", "OverSize Int32 " & ElementIndex, ElementType.etInt32, 0, False, False)
                         Next
                     End If
                 Case Else
                     Dim i As Int32
                     For i = 0 To sSize / 4 - 1
-                        srcType.DefineElement("UnIdentified" & sStartBlock, "Section", ElementType.etInt32, 0, False, False)
+                        srcType.DefineElement("UnIdentified" & BlockNum, "Section", ElementType.etInt32, 0, False, False)
                     Next
             End Select
 
             srcType.ReadAll(ms)
             m_Sections.Add(SecNum, srcType)
             SecNum += 1
-            sStartBlock += 1
+            BlockNum += 1
         End While
 
         If ms.Position < ms.Length Then
@@ -774,8 +774,8 @@ Public Class FlmReaderCore
             srcUnknown.Desc = "Unknown Section, following DataSections.  Probably due to a Definition Error in the last read DataSection!"
             srcUnknown.Type = ElementType.etVaries
             srcUnknown.NoChanges = True
-            For SectionInfo = 0 To (ms.Length - ms.Position) / 4 - 1
-                srcUnknown.DefineElement("ErrorUnk" & SectionInfo, "Unknown element as Int32", ElementType.etInt32, 0, False, False)
+            For ElementIndex = 0 To (ms.Length - ms.Position) / 4 - 1
+                srcUnknown.DefineElement("ErrorUnk" & ElementIndex, "Unknown element as Int32", ElementType.etInt32, 0, False, False)
             Next
             srcUnknown.ReadAll(ms)
             m_Sections.Add(SecNum, srcUnknown)
@@ -806,15 +806,15 @@ Public Class FlmReaderCore
     Public Function Write(ByVal FileName As String) As Boolean
         'Save current Document to FileName
         Dim wr As BinaryWriter = Nothing
-        Dim SectionInfo, FieldIndex As Int32
+        Dim SectionIndex, FieldIndex As Int32
         Dim fs As FileStream
         Dim sct As Section
         Dim elm As Element
         Try
             fs = New FileStream(FileName, FileMode.Create, FileAccess.Write)
             wr = New BinaryWriter(fs)
-            For SectionInfo = 0 To m_Sections.Count - 1
-                sct = m_Sections.Item(SectionInfo)
+            For SectionIndex = 0 To m_Sections.Count - 1
+                sct = m_Sections.Item(SectionIndex)
                 For FieldIndex = 0 To sct.Count - 1
                     elm = sct.Item(FieldIndex)
                     ' BinaryWriter writes each value little-endian at the width of its type, and
@@ -876,9 +876,9 @@ Public Class FlmReaderCore
     Public Sub RecalcTEO()
         'determine if TET's have been altered and recalculate the TEO array for consistency
         '
-        Dim src, prevsrc As String
+        Dim sText, sPrevText As String
         Dim sTEOffset As Int32
-        Dim NOutS As String
+        Dim sPadded As String
         Dim SectionNum, TEOCount, LastTE, TextLength As Int32
         Dim MainHeader, TEOffsets, TextElements As Section
         SectionNum = 0
@@ -894,42 +894,42 @@ Public Class FlmReaderCore
         TextElements = m_Sections.Item(SectionNum + 1)
         LastTE = TextElements.Count - 1
         For TEOCount = 1 To LastTE
-            prevsrc = CStr(TextElements.Item(TEOCount - 1).Value)
+            sPrevText = CStr(TextElements.Item(TEOCount - 1).Value)
             ' Each offset is the previous offset plus the previous entry's length in characters,
             ' and offset 0 is kept as read. Texts of 4 and 8 characters after offset 0 give
             ' offsets 0, 4 and 12. The last entry's length never feeds an offset, so padding it
             ' afterwards cannot shift them.
-            sTEOffset = CInt(TEOffsets.Item(TEOCount - 1).Value) + prevsrc.Length
+            sTEOffset = CInt(TEOffsets.Item(TEOCount - 1).Value) + sPrevText.Length
             TEOffsets.Item(TEOCount).Value = sTEOffset
         Next
         'Store updated TEO Section
         m_Sections.Item(SectionNum) = TEOffsets
 
         'remove NULL bytes from last TextEntry
-        src = CStr(TextElements.Item(LastTE).Value)
+        sText = CStr(TextElements.Item(LastTE).Value)
         ' Every null character in the last entry is removed, not only the trailing ones, before
         ' fresh padding is added below. This keeps repeated calls from stacking padding as long as
         ' the other entries are unchanged.
-        src = Replace(src, vbNullChar, vbNullString)
-        TextElements.Item(LastTE).Value = src
+        sText = Replace(sText, vbNullChar, vbNullString)
+        TextElements.Item(LastTE).Value = sText
 
         'pad out last text entry to multiple of 4 bytes
         TEOCount = 0
         Do Until TEOCount > LastTE
-            src = CStr(TextElements.Item(TEOCount).Value)
+            sText = CStr(TextElements.Item(TEOCount).Value)
             ' After the loop TEOCount is LastTE + 1, so TEOCount - 1 below refers to the last
             ' entry.
             TEOCount += 1
-            TextLength += src.Length
+            TextLength += sText.Length
         Loop
-        NOutS = CStr(TextElements.Item(TEOCount - 1).Value)
+        sPadded = CStr(TextElements.Item(TEOCount - 1).Value)
         ' Mod binds tighter than minus, so this is 4 - (TextLength Mod 4). A total of 13
         ' characters gets 3 nulls and reaches 16. A total already divisible by 4, such as 16, gets
         ' four nulls and reaches 20. TextLength counts the characters of every entry, with the
         ' last entry already stripped of nulls.
-        NOutS = NOutS & New String(vbNullChar, 4 - TextLength Mod 4 Mod 4)
-        TextElements.Item(TEOCount - 1).Value = NOutS
-        TextElements.Item(TEOCount - 1).Size = NOutS.Length
+        sPadded = sPadded & New String(vbNullChar, 4 - TextLength Mod 4 Mod 4)
+        TextElements.Item(TEOCount - 1).Value = sPadded
+        TextElements.Item(TEOCount - 1).Size = sPadded.Length
 
         'recalculate the size of the TextElements block
         MainHeader = m_Sections.Item(0)
