@@ -823,39 +823,28 @@ Public Class FlmReaderCore
                     ' InvalidCastException. Only etInt32 converts, using CInt.
                     Select Case elm.Type
                         Case ElementType.etBoolean
-                            Dim testval As Boolean = DirectCast(elm.Value, Boolean)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, Boolean))
                         Case ElementType.etByte
-                            Dim testval As Byte = DirectCast(elm.Value, Byte)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, Byte))
                         Case ElementType.etSByte
-                            Dim testval As SByte = DirectCast(elm.Value, SByte)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, SByte))
                         Case ElementType.etInt16
-                            Dim testval As Short = DirectCast(elm.Value, Short)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, Short))
                         Case ElementType.etUInt16
-                            Dim testval As UInt16 = DirectCast(elm.Value, UInt16)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, UInt16))
                         Case ElementType.etInt32
-                            Dim testval As Int32 = CInt(elm.Value)
-                            wr.Write(testval)
+                            wr.Write(CInt(elm.Value))
                         Case ElementType.etUInt32
-                            Dim testval As UInt32 = DirectCast(elm.Value, UInt32)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, UInt32))
                         Case ElementType.etInt64
-                            Dim testval As Int64 = DirectCast(elm.Value, Int64)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, Int64))
                         Case ElementType.etSingle
-                            Dim testval As Single = DirectCast(elm.Value, Single)
-                            wr.Write(testval)
+                            wr.Write(DirectCast(elm.Value, Single))
                         Case ElementType.etText
-                            Dim testval As String = DirectCast(elm.Value, String)
                             ' Chars go through the writer's default UTF-8 encoding with no length
                             ' prefix. Bytes therefore equal characters only for ASCII text, while
                             ' offsets and sizes elsewhere count characters.
-                            Dim arr() As Char = testval.ToCharArray
-                            wr.Write(arr)
+                            wr.Write(DirectCast(elm.Value, String).ToCharArray)
                     End Select
                 Next
             Next
