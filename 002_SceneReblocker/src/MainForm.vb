@@ -98,7 +98,7 @@ Public Class MainForm
 	Private Sub PrepData()
 		txtDetails.Clear()
 		Dim iT8, iAnim, iMP, iBranch, iCamera, iFX, iProp, iT0, iActor, iT4 As Integer
-		Dim CurrSect As New Section
+		Dim CurrSect As Section
 		Dim i As Integer
 		Dim SectName As String
 		Dim sTmp As String
@@ -148,7 +148,7 @@ Public Class MainForm
 						gPoints.Add(New System.Drawing.PointF(tmpPos.X, tmpPos.Y))
 						iAnim += 1
 					Case "MotionPath"
-						Dim tmpPos(5) As Pos3D
+						Dim tmpPos As Pos3D()
 						Dim iExtra As Integer
 						tmpPos = GetMoPathXYZ(CurrSect)
 						FindMin(hMinX, hMinY, hMinZ, tmpPos(0))
@@ -190,7 +190,7 @@ Public Class MainForm
 						gPoints.Add(New System.Drawing.PointF(tmpPos.X, tmpPos.Y))
 						iActor += 1
 					Case "Camera"
-						Dim tmpPos(2) As Pos3D
+						Dim tmpPos As Pos3D()
 						tmpPos = GetCameraXYZ(CurrSect)
 						' Both camera points go into the list, so the transform loop takes two for
 						' each camera.
@@ -280,7 +280,7 @@ Public Class MainForm
 	''' matrix.
 	''' </summary>
 	Private Sub btnGo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnGo.Click
-		Dim CurrSect As New Section
+		Dim CurrSect As Section
 		Dim iPt0 As Integer
 		Dim i As Integer
 		Dim catMatrix As New Drawing2D.Matrix
@@ -291,10 +291,8 @@ Public Class MainForm
 		' chosen center rather than the origin.
 		If (numRot.Value <> 0) Then catMatrix.RotateAt(Convert.ToSingle(numRot.Value), New System.Drawing.PointF(Convert.ToSingle(numCtrX.Value), Convert.ToSingle(numCtrY.Value)))
 		catMatrix.Translate(Convert.ToSingle(numX.Value), Convert.ToSingle(numY.Value))
-		Dim dPoints(gPoints.Count) As System.Drawing.PointF
-		' ToArray replaces the array declared above, and TransformPoints then overwrites it in
-		' place. gPoints itself stays unchanged.
-		dPoints = gPoints.ToArray
+		' TransformPoints overwrites this copy in place. gPoints itself stays unchanged.
+		Dim dPoints As System.Drawing.PointF() = gPoints.ToArray
 		catMatrix.TransformPoints(dPoints)
 
 		Dim SectName As String
